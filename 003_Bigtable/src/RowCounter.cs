@@ -1,0 +1,36 @@
+using System;
+using System.Data.SqlClient;
+
+namespace Bigtable
+{
+	class RowCounter
+	{
+
+		[STAThread]
+		static void Main(string[] args)
+		{
+			SqlConnection conn = new SqlConnection ("server=.;integrated security=sspi;database=pubs");
+			SqlCommand bigtable = new SqlCommand ("select * from bigtable", conn);
+			try {
+				conn.Open();
+				SqlDataReader rdr = bigtable.ExecuteReader ();
+				
+				int i = 0;
+				// Counts rows on the client by reading each one, so every row of the table crosses
+				// the network; a server-side count would skip the read.
+				while (rdr.Read ())
+					i++;
+
+				Console.WriteLine ("number of rows = {0}", i);
+				rdr.Close ();
+			} catch (Exception e) {
+				Console.WriteLine (e.Message);
+			} finally {
+				// Runs even when Open or ExecuteReader throws, so the command and connection are
+				// released on every path.
+				bigtable.Dispose ();
+				conn.Dispose();
+			}
+		}
+	}
+}
