@@ -198,11 +198,10 @@ Public NotInheritable Class COutlookManager
         Dim ot As Object = Nothing
         Dim nRetVersion As Integer = 0
         Try
-            Dim tpOt As Type = Type.GetTypeFromProgID(OUTLOOK_APPLICATION)
-            ot = Activator.CreateInstance(tpOt)
+            ot = CreateObject(OUTLOOK_APPLICATION)
             ' Read late-bound, so this assembly needs no reference to a particular Outlook interop
             ' version.
-            Dim strVersion As String = CStr(tpOt.InvokeMember(OUTLOOK_VERSION_PARAM, Reflection.BindingFlags.GetProperty, Nothing, ot, Nothing))
+            Dim strVersion As String = CStr(ot.GetType().InvokeMember(OUTLOOK_VERSION_PARAM, Reflection.BindingFlags.GetProperty, Nothing, ot, Nothing))
             ot = Nothing
             ' Only the major part is kept, e.g. "11.0.5608" gives 11. A version without a dot, or
             ' any failure, returns 0, which GetOutlookTool treats as an unknown version.

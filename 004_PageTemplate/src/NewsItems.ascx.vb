@@ -25,6 +25,10 @@ MustInherit Public Class NewsItems
 		Dim strFilter As String = Me.NewsFilter
 		Dim strCache As String = Me.CacheName
 		Dim iCacheDuration As Integer = Me.CacheDuration
+		If Cache(strCache) Is Nothing Then
+			SyriVo.Components.NewsFunctions.UpdateCache(strCache, strURL, strFilter, iCacheDuration)
+		End If
+		phArrayContents.Controls.Add(New System.Web.UI.LiteralControl(CStr(Cache(strCache))))
 
 		Dim litDelay As New System.Web.UI.LiteralControl
 		' Rendered as a bare number. Stays 0 unless HeadlineDelay is set, with no range check.

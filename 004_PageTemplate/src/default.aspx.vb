@@ -3,7 +3,7 @@
 ''' default.aspx.
 ''' </summary>
 Public Class _Default
-    Inherits XmlTemplate.Web.Controls.BasePage
+    Inherits EGov.Web.BasePage
 
 #Region " Web Form Designer Generated Code "
 

@@ -108,7 +108,7 @@ namespace OutlookBinding
                 case COutlookManager.OutlookState.Stopped:
                     Interaction.MsgBox("Stopped", MsgBoxStyle.OkOnly, null);
                     break;
-                case COutlookManager.OutlookState.MailArrived:
+                case COutlookManager.OutlookState.NewMail:
                     // Filled in by the call below through the ref parameter.
                     COutlook.MailDetails mail = default(COutlook.MailDetails);
 

@@ -51,6 +51,12 @@ namespace SyriVo.Components
 			{
 				output = String.Empty;
 			}
+			finally
+			{
+				// An open response keeps its connection, and after two the next request waits.
+				if (webResp != null)
+					webResp.Close();
+			}
 
 			return output;
 		}

@@ -107,6 +107,9 @@ namespace SyriVo.Web
 			string _url = this.URL;
 			string _filter = this.NewsFilter;
 			int _duration = this.CacheDuration;
+			if (Cache[_cacheName] == null)
+				NewsFunctions.UpdateCache(_cacheName, _url, _filter, _duration);
+			phArrayContents.Controls.Add(new LiteralControl((string)Cache[_cacheName]));
 
 			LiteralControl lcHeadlineDelay = new LiteralControl();
 			// Rendered as plain text into the placeholder, so the delay reaches the markup as a

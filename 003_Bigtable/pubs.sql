@@ -1,0 +1,2 @@
+-- The pubs database's bigtable, which RowCounter counts.
+create table bigtable (id serial primary key, name text);
