@@ -1,19 +1,19 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using LoginControl;
 using Xunit;
 
-// 006's control in a page of its own, its buttons clicked as a postback raises them.
+// 006's control driven through its members and events, its buttons clicked by raising their Click.
 public class LoginFormTests
 {
 	readonly LoginForm form = new LoginForm { Application = "1" };
 
 	public LoginFormTests()
 	{
-		new Page { EnableEventValidation = false }.Controls.Add(form);
 		Assert.Equal("User ID:", form.UserIDLabel);
 	}
 
@@ -24,7 +24,8 @@ public class LoginFormTests
 
 	void Click(string text)
 	{
-		((IPostBackEventHandler)All(form).OfType<Button>().Single(b => b.Text == text)).RaisePostBackEvent(null);
+		var button = All(form).OfType<Button>().Single(b => b.Text == text);
+		typeof(Button).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(button, new object[] { EventArgs.Empty });
 	}
 
 	string Shown()
