@@ -16,7 +16,7 @@ while (true)
 {
     var client = listener.AcceptTcpClient();
     var session = new Session(client.GetStream(), args[0]);
-    new Thread(() => { try { session.Run(); } catch (Exception e) { Console.WriteLine(e.Message); } finally { session.Close(); client.Close(); } }).Start();
+    new Thread(() => { try { session.Run(); } catch (Exception e) when (e is not EndOfStreamException) { Console.WriteLine(e.Message); } catch (EndOfStreamException) { } finally { session.Close(); client.Close(); } }).Start();
 }
 
 class Session(NetworkStream stream, string postgres)
