@@ -68,8 +68,12 @@ namespace Outlook
 					quit();
 				return;
 			}
-			foreach (var mail in Mails())
-				if (seen.Add(mail) && newMail != null)
+			// Ticks overlap while a handler waits (a message box), so only one at a time takes new mail.
+			List<string> arrived;
+			lock (seen)
+				arrived = Mails().Where(seen.Add).ToList();
+			foreach (var mail in arrived)
+				if (newMail != null)
 					newMail();
 		}
 
