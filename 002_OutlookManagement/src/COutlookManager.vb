@@ -310,11 +310,12 @@ Public NotInheritable Class COutlookManager
         Signal(OutlookState.Stopped)
         Try
             Me.m_ot.TidyOutlook()
-            Me.m_ot = Nothing
         Catch exp As Exception
             Signal(OutlookState.ExceptionDuringTidy)
             EventLog.WriteEntry(APP_NAME, exp.Message.ToString, EventLogEntryType.Error)
         Finally
+            ' Cleared even when tidying failed, so later ticks do not unbind the same helper again.
+            Me.m_ot = Nothing
             System.GC.Collect()
             System.GC.WaitForPendingFinalizers()
         End Try

@@ -106,6 +106,9 @@ Public Class BasePage
     '@ Desc : This function will suround the whole page with <HTML> tag, add stylesheet, javascript
     '@ --------------------------------------------------------------------------------------------
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
+        ' Raises Init first, so Page_Init handlers here and in derived pages run before the frame
+        ' is built.
+        MyBase.OnInit(e)
         Dim strBuilder As New System.Text.StringBuilder
         strBuilder.Append("<html>")
         strBuilder.Append(ControlChars.Lf)
@@ -114,7 +117,7 @@ Public Class BasePage
         strBuilder.Append("<title>")
         ' VB compares Nothing as equal to an empty string, so a title that was never set falls
         ' back to the configured BaseTitle. PageTitle only takes effect if it is set before
-        ' OnInit runs.
+        ' this point, for example in a Page_Init handler.
         If PageTitle Is Nothing Or PageTitle = String.Empty Then
             strBuilder.Append(baseTitle)
         Else

@@ -240,10 +240,10 @@ namespace LoginControl {
 				      Failure(sender, e);
 				}
 			else if (_applicationID == "2")
-				if (txtUserName.Text == "App1User" && txtPassword.Text=="Password1") {
-				   _retUser.UserID = 1;
-				   _retUser.UserName = "App1User";
-				   _retUser.Email = "App1User@noemail.example";
+				if (txtUserName.Text == "App2User" && txtPassword.Text=="Password2") {
+				   _retUser.UserID = 2;
+				   _retUser.UserName = "App2User";
+				   _retUser.Email = "App2User@noemail.example";
 				   if (Success != null)
 				      Success(sender, e);
 				}
@@ -251,6 +251,9 @@ namespace LoginControl {
 				   if (Failure != null)
 				      Failure(sender, e);
 				}
+			// An unknown application has no accounts, so its login fails.
+			else if (Failure != null)
+				Failure(sender, e);
 		}
 
 		// Expose and default key properties.
@@ -300,14 +303,15 @@ namespace LoginControl {
 		public string ButtonText {
 			get {
 				EnsureChildControls();
-				// In password-change mode btnLogIn is not created, so reading or setting
-				// ButtonText then throws.
-				return btnLogIn.Text;
+				// In password-change mode btnLogIn is not created; the login button comes back
+				// reading "Login", and a value set meanwhile is dropped.
+				return btnLogIn != null ? btnLogIn.Text : "Login";
 			}
 
 			set {
 				EnsureChildControls();
-				btnLogIn.Text = value;
+				if (btnLogIn != null)
+					btnLogIn.Text = value;
 			}
 		}
 

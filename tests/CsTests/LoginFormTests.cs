@@ -58,6 +58,16 @@ public class LoginFormTests
 	}
 
 	[Fact]
+	public void ButtonTextReadsLoginWhenTheControlStartsInPasswordChangeMode()
+	{
+		var changing = new LoginForm();
+		// As on a postback from the password-change form, whose view state holds the mode.
+		((StateBag)typeof(Control).GetProperty("ViewState", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(changing))["ChangePWD"] = true;
+		changing.ButtonText = "Sign in";
+		Assert.Equal("Login", changing.ButtonText);
+	}
+
+	[Fact]
 	public void CancelReturnsToTheLoginFormWithNoMessage()
 	{
 		Click("Change Password");

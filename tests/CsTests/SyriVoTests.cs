@@ -37,14 +37,19 @@ public class SyriVoTests
 	}
 
 	[Fact]
-	public void NewsItemsRendersWithNoHeadlinesWhenTheFeedIsUnreachable()
+	public void NewsItemsFetchesEachCacheAndRendersNoHeadlinesWhenTheFeedIsUnreachable()
 	{
 		var page = "unreachable" + Guid.NewGuid().ToString("N") + ".aspx";
-		File.WriteAllText("../../../../../008_SyriVo/src/" + page, "<%@ Page Language=\"C#\" %><%@ Register TagPrefix=\"uc\" TagName=\"NewsItems\" Src=\"Web/NewsItems.ascx\" %>"
-			+ "<uc:NewsItems runat=\"server\" URL=\"http://localhost:9/news.xml\" CacheName=\"" + page + "\" CacheDuration=\"1\" HeadlineDelay=\"3000\" />");
+		var controls = "<uc:NewsItems runat=\"server\" URL=\"http://localhost:9/news.xml\" CacheName=\"" + page + "\" CacheDuration=\"1\" HeadlineDelay=\"3000\" />";
+		// Three fetches in one request: each must release its connection for the next.
+		for (int i = 1; i <= 3; i++)
+			controls += "<uc:NewsItems runat=\"server\" URL=\"http://localhost:8095/news.xml\" CacheName=\"" + page + i + "\" CacheDuration=\"1\" HeadlineDelay=\"3000\" />";
+		File.WriteAllText("../../../../../008_SyriVo/src/" + page, "<%@ Page Language=\"C#\" %><%@ Register TagPrefix=\"uc\" TagName=\"NewsItems\" Src=\"Web/NewsItems.ascx\" %>" + controls);
 		try
 		{
-			Assert.Contains("var news = [], next = 0;", Web.Get(Site + page));
+			var html = Web.Get(Site + page);
+			Assert.Contains("var news = [], next = 0;", html);
+			Assert.Equal(3, Regex.Matches(html, "var news = \\[\"http://news.example/1\"").Count);
 		}
 		finally
 		{

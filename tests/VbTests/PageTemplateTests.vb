@@ -29,6 +29,18 @@ Public Class PageTemplateTests
     End Sub
 
     <Fact>
+    Public Sub PageInitHandlersRunBeforeTheFrameIsBuilt()
+        Dim folder As String = "init" & Guid.NewGuid().ToString("N")
+        Directory.CreateDirectory(WebRoot & folder)
+        Try
+            File.WriteAllText(WebRoot & folder & "/default.aspx", "<%@ Page Language=""C#"" Inherits=""EGov.Web.BasePage"" %><script runat=""server"">void Page_Init(object sender, EventArgs e) { PageTitle = ""Set in Init""; }</script>")
+            Assert.StartsWith("<html>" & vbLf & "<head>" & vbLf & "<title>Set in Init</title>", Page(folder & "/default.aspx"))
+        Finally
+            Directory.Delete(WebRoot & folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OtherPathsRedirectToTheMainSiteWithTheirLastSegmentAndQuery()
         Using response As HttpWebResponse = Fetch("news/2004/item.aspx?id=5&page=2")
             Assert.Equal(HttpStatusCode.Found, response.StatusCode)

@@ -54,6 +54,8 @@ namespace SyriVo.Components
 			finally
 			{
 				// An open response keeps its connection, and after two the next request waits.
+				if (newsReader != null)
+					newsReader.Close();
 				if (webResp != null)
 					webResp.Close();
 			}
