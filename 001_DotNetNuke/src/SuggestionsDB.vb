@@ -47,8 +47,7 @@ Public Class SuggestionsDB
         ' CloseConnection leaves the connection open until the caller closes the returned
         ' reader. A reader that is never closed keeps its connection from going back to the
         ' pool.
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     Public Function GetSingleSuggestion(ByVal SuggestionID As Integer, ByVal ModuleId As Integer) As SqlDataReader
@@ -56,8 +55,7 @@ Public Class SuggestionsDB
         ' This has two slots, SuggestionID then ModuleId, in the order of the signature.
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object(1) {SuggestionID, ModuleId}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     Public Sub UpdateSuggestion(ByVal SuggestionID As Integer, ByVal SuggestionTypeID As Integer, ByVal UserName As String, ByVal Title As String, ByVal Description As String)
@@ -79,24 +77,21 @@ Public Class SuggestionsDB
         Dim myConnection As New SqlConnection(Globals.GetDBConnectionString())
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object(1) {ModuleID, Type}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     Public Function DeleteSuggestionType(ByVal SuggestionTypeID As Integer, ByVal ModuleID As Integer) As SqlDataReader
         Dim myConnection As New SqlConnection(Globals.GetDBConnectionString())
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object(1) {SuggestionTypeID, ModuleID}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     Public Function GetSuggestionTypes(ByVal ModuleID As Integer) As SqlDataReader
         Dim myConnection As New SqlConnection(Globals.GetDBConnectionString())
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object(0) {ModuleID}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     Public Function UpdateSuggestionType(ByVal SuggestionTypeID As Integer, ByVal ModuleID As Integer, ByVal SuggestionType As String) As SqlDataReader
@@ -104,8 +99,7 @@ Public Class SuggestionsDB
         ' New Object(2) holds three values: SuggestionTypeID, ModuleID and SuggestionType.
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object(2) {SuggestionTypeID, ModuleID, SuggestionType}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
 #End Region
@@ -117,8 +111,7 @@ Public Class SuggestionsDB
         ' The array is empty because this method takes no parameters.
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object() {}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     ''' <summary>
@@ -128,8 +121,7 @@ Public Class SuggestionsDB
         Dim myConnection As New SqlConnection(Globals.GetDBConnectionString())
         Dim myCommand As SqlCommand = SqlCommandGenerator.GenerateCommand(myConnection, CType(System.Reflection.MethodBase.GetCurrentMethod(), MethodInfo), New Object(0) {TabID}, CommandType.StoredProcedure, "")
         myConnection.Open()
-        Dim result As SqlDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-        Return result
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
 #End Region
