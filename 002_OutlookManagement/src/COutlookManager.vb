@@ -177,14 +177,11 @@ Public NotInheritable Class COutlookManager
                 m_bBusy = True
                 oManager.StopTimer()
                 oManager.UnbindFromOutlook()
-                Dim dtJustSeconds As DateTime = New DateTime
-                Dim dtJustSecNow As DateTime = New DateTime
-                dtJustSeconds = DateTime.UtcNow
-                dtJustSeconds = dtJustSeconds.AddSeconds(5)
+                Dim dtDeadline As DateTime = DateTime.UtcNow.AddSeconds(5)
                 ' Waits up to 5 seconds (UtcNow + 5 s) for the window to disappear after
                 ' unbinding, so the next tick does not still see a closing window and bind again
                 ' at once.
-                While Not (COutlookManager.FindWindow(OUTLOOK_WINDOW_NAME, Nothing) = 0) AndAlso (DateTime.Compare(dtJustSeconds, DateTime.UtcNow) > 0)
+                While Not (COutlookManager.FindWindow(OUTLOOK_WINDOW_NAME, Nothing) = 0) AndAlso (DateTime.Compare(dtDeadline, DateTime.UtcNow) > 0)
                 End While
                 m_bBusy = False
                 oManager.StartTimer()
@@ -205,9 +202,9 @@ Public NotInheritable Class COutlookManager
             ot = Nothing
             ' Only the major part is kept, e.g. "11.0.5608" gives 11. A version without a dot, or
             ' any failure, returns 0, which GetOutlookTool treats as an unknown version.
-            Dim nVer As Integer = strVersion.IndexOf(SEP)
-            If nVer > -1 Then
-                Dim strIntVer As String = strVersion.Substring(0, nVer)
+            Dim nSepPos As Integer = strVersion.IndexOf(SEP)
+            If nSepPos > -1 Then
+                Dim strIntVer As String = strVersion.Substring(0, nSepPos)
                 nRetVersion = CInt(strIntVer)
             End If
         Catch exp As Exception
@@ -232,17 +229,17 @@ Public NotInheritable Class COutlookManager
                     m_nLastStep = LastStep.Found_Version_11
                     olkAsm = System.Reflection.Assembly.Load(OUTLOOK_2003_ASSEMBLY)
                     tp = olkAsm.GetType(OUTLOOK_2003_TYPE)
-                    m_nLastStep = LastStep.Found_Version_11
+                    m_nLastStep = LastStep.Loaded_Version_11
                 Case 10
                     m_nLastStep = LastStep.Found_Version_10
                     olkAsm = System.Reflection.Assembly.Load(OUTLOOK_2002_ASSEMBLY)
                     tp = olkAsm.GetType(OUTLOOK_2002_TYPE)
-                    m_nLastStep = LastStep.Found_Version_10
+                    m_nLastStep = LastStep.Loaded_Version_10
                 Case 9
                     m_nLastStep = LastStep.Found_Version_9
                     olkAsm = System.Reflection.Assembly.Load(OUTLOOK_2000_ASSEMBLY)
                     tp = olkAsm.GetType(OUTLOOK_2000_TYPE)
-                    m_nLastStep = LastStep.Found_Version_9
+                    m_nLastStep = LastStep.Loaded_Version_9
                 Case Else
                     m_nLastStep = LastStep.Unknown_Version
                     Return Nothing
@@ -285,7 +282,7 @@ Public NotInheritable Class COutlookManager
             bRet = True
         Catch exp As Exception
             Signal(OutlookState.ExceptionDuringInit)
-            EventLog.WriteEntry(APP_NAME, exp.Message.ToString, EventLogEntryType.Error)
+            EventLog.WriteEntry(APP_NAME, exp.Message, EventLogEntryType.Error)
         End Try
         Return bRet
     End Function
@@ -312,7 +309,7 @@ Public NotInheritable Class COutlookManager
             Me.m_ot.TidyOutlook()
         Catch exp As Exception
             Signal(OutlookState.ExceptionDuringTidy)
-            EventLog.WriteEntry(APP_NAME, exp.Message.ToString, EventLogEntryType.Error)
+            EventLog.WriteEntry(APP_NAME, exp.Message, EventLogEntryType.Error)
         Finally
             ' Cleared even when tidying failed, so later ticks do not unbind the same helper again.
             Me.m_ot = Nothing
@@ -330,7 +327,7 @@ Public NotInheritable Class COutlookManager
 #End Region
 
 
-    <DllImport("user32.dll", EntryPoint:="FindWindow")> _
+    <DllImport(USER_DLL, EntryPoint:="FindWindow")> _
     Public Shared Function FindWindow(ByVal strClassName As String, ByVal strWindowName As String) As Integer
     End Function
 
