@@ -10,10 +10,10 @@ namespace Bigtable
 		static void Main(string[] args)
 		{
 			SqlConnection conn = new SqlConnection ("server=.;integrated security=sspi;database=pubs");
-			SqlCommand bigtable = new SqlCommand ("select * from bigtable", conn);
+			SqlCommand cmd = new SqlCommand ("select * from bigtable", conn);
 			try {
 				conn.Open();
-				SqlDataReader rdr = bigtable.ExecuteReader ();
+				SqlDataReader rdr = cmd.ExecuteReader ();
 				
 				int i = 0;
 				// Counts rows on the client by reading each one, so every row of the table crosses
@@ -28,7 +28,7 @@ namespace Bigtable
 			} finally {
 				// Runs even when Open or ExecuteReader throws, so the command and connection are
 				// released on every path.
-				bigtable.Dispose ();
+				cmd.Dispose ();
 				conn.Dispose();
 			}
 		}
