@@ -101,15 +101,13 @@ namespace SyriVo.Web
 
 		private void Page_Load(object sender, System.EventArgs e)
 		{
-			// These locals shadow the fields of the same name and only read the effective property
-			// values.
-			string _cacheName = this.CacheName;
-			string _url = this.URL;
-			string _filter = this.NewsFilter;
-			int _duration = this.CacheDuration;
-			if (Cache[_cacheName] == null)
-				NewsFunctions.UpdateCache(_cacheName, _url, _filter, _duration);
-			phArrayContents.Controls.Add(new LiteralControl((string)Cache[_cacheName]));
+			string cacheName = this.CacheName;
+			string url = this.URL;
+			string filter = this.NewsFilter;
+			int duration = this.CacheDuration;
+			if (Cache[cacheName] == null)
+				NewsFunctions.UpdateCache(cacheName, url, filter, duration);
+			phArrayContents.Controls.Add(new LiteralControl((string)Cache[cacheName]));
 
 			LiteralControl lcHeadlineDelay = new LiteralControl();
 			// Rendered as plain text into the placeholder, so the delay reaches the markup as a
