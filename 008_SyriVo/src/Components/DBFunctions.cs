@@ -15,8 +15,7 @@ namespace SyriVo.Components
 		public static SqlConnection GetDataConnection()
 		{
 			string strConnection = ConfigurationSettings.AppSettings["SyriVoDSN"];
-			SqlConnection objConnection = new SqlConnection(strConnection);
-			return objConnection;
+			return new SqlConnection(strConnection);
 		}
 	}
 }

@@ -12,10 +12,10 @@ namespace SyriVo.UserControls
 
 		private void Page_Load(object sender, System.EventArgs e)
 		{
-			DataSet dTable = new DataSet();
+			DataSet dSet = new DataSet();
 			// Without an error handler, a missing or malformed file fails the page load.
-			dTable.ReadXml( Server.MapPath("XML/CodeSections.xml") );
-			lstArticles.DataSource = dTable.Tables[0].DefaultView;
+			dSet.ReadXml( Server.MapPath("XML/CodeSections.xml") );
+			lstArticles.DataSource = dSet.Tables[0].DefaultView;
 
 			lstArticles.DataBind();
 		}

@@ -15,11 +15,11 @@ namespace SyriVo.UserControls
 		/// </summary>
 		private void Page_Load(object sender, System.EventArgs e)
 		{
-			DataSet dTable = new DataSet();
+			DataSet dSet = new DataSet();
 			try
 			{
-				dTable.ReadXml( Server.MapPath("XML/KBAlertz.xml"), XmlReadMode.ReadSchema );
-				DataView dView = dTable.Tables[0].DefaultView;
+				dSet.ReadXml( Server.MapPath("XML/KBAlertz.xml"), XmlReadMode.ReadSchema );
+				DataView dView = dSet.Tables[0].DefaultView;
 				// Keeps rows whose Title contains XML, schema or XSL; the list is hidden when none
 				// match.
 				dView.RowFilter = "Title LIKE '%XML%' OR Title LIKE '%schema%' OR Title LIKE '%XSL%'";
